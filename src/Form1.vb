@@ -25,7 +25,7 @@ Public Class Form1
 
     WithEvents SerialPortWatcher As ManagementEventWatcher
     Dim port_index As Integer
-    Dim last_port As String
+    Dim last_port As String = ""
 
     Dim def_color As String
 
@@ -60,14 +60,12 @@ Public Class Form1
 
         Try
             With ToolStripComboBox1
-                ' Clearing the items resets SelectedIndex to -1, so the next line always picks the
-                ' first port when there is one.
                 .Items.Clear()
                 .Items.AddRange(SerialPort.GetPortNames)
-                If .SelectedIndex = -1 AndAlso .Items.Count > 0 Then .SelectedIndex = 0
 
                 ' The remembered port wins over the first entry whenever it is still present.
                 If .Items.Contains(last_port) Then .SelectedIndex = .Items.IndexOf(last_port)
+                If .SelectedIndex = -1 AndAlso .Items.Count > 0 Then .SelectedIndex = 0
                 Debug.WriteLine(.SelectedText)
             End With
         Catch ex As Exception
@@ -491,12 +489,10 @@ Public Class Form1
                         ToolStrip1.Visible = True
 
 
+                    Else
+                        MsgBox("Wrong Password")
                     End If
 
-                Else
-                    ' the 'X' of the form was used, or the cancel button was clicked, so no need to log in
-
-                    MsgBox("Wrong Password")
                 End If
             End Using
 
@@ -526,7 +522,6 @@ Public Class Form1
             ToolStripButton2.Enabled = True
             SerialPort1.PortName = ToolStripComboBox1.Text
             SerialPort1.BaudRate = 115200
-            SerialPort1.ReceivedBytesThreshold = 1
 
             SerialPort1.Open()
             printlog(Now.ToString("G") + ": Connected to port " + SerialPort1.PortName + " " + CStr(SerialPort1.BaudRate), "Green")
@@ -563,7 +558,7 @@ Public Class Form1
                     Dim B As Integer = RichTextBox1.GetLineFromCharIndex(RichTextBox1.SelectionStart)
                     Debug.WriteLine(CStr(A) + " : " + CStr(B))
                     If (A = B) Then
-                        RichTextBox1.Select(RichTextBox1.Text.Length, 1)
+                        RichTextBox1.Select(RichTextBox1.Text.Length - 1, 1)
                         RichTextBox1.SelectedText = ""
                     End If
                 End If
