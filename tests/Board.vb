@@ -21,9 +21,9 @@ Public Class Board
         WaitFor(Function() Form.RichTextBox1.Text.Contains(FwUpdate.My.Settings.RNOTE))
     End Sub
 
-    Public Sub Attach(Optional version As String = "0500", Optional product As String = "HID USB Bootloader")
+    Public Sub Attach(Optional version As String = "0500")
         File.WriteAllLines(Path.Combine(Bus, "board"), {"VendorId=04D8", "ProductId=003C", "Version=" + version,
-                                                        "Manufacturer=Microchip Technology Inc.", "Product=" + product})
+                                                        "Manufacturer=Microchip Technology Inc.", "Product=HID USB Bootloader"})
     End Sub
 
     Public Sub Detach()
