@@ -140,7 +140,7 @@ Public Class Form1
 
         Catch ex As Exception
             printlog(Now.ToString("G") + " ERROR :  " + ex.Message, "Red")
-            End
+            Return False
         End Try
         End
         Return False
@@ -164,6 +164,7 @@ Public Class Form1
             If HidSearchThread IsNot Nothing Then
                 HidSearchThread.Abort()
             End If
+            If SerialPortWatcher IsNot Nothing Then SerialPortWatcher.Stop()
         Catch ex As Exception
             printlog(Now.ToString("G") + " ERROR :  " + ex.Message, "Red")
         End Try
@@ -344,7 +345,7 @@ Public Class Form1
 
     Private Sub myDevice_Inserted() Handles myDevice.Inserted
 
-        ToolStripStatusLabel1.Text = "USB Attached"
+        FwUpdate.Invoke.InvokeControl(StatusStrip1, Sub(x As StatusStrip) ToolStripStatusLabel1.Text = "USB Attached")
         Thread.Sleep(1000)
         printlog("")
 
@@ -380,7 +381,7 @@ Public Class Form1
 
 
     Private Sub myDevice_Removed() Handles myDevice.Removed
-        ToolStripStatusLabel1.Text = "USB Detached"
+        FwUpdate.Invoke.InvokeControl(StatusStrip1, Sub(x As StatusStrip) ToolStripStatusLabel1.Text = "USB Detached")
         Thread.Sleep(1000)
         printlog("")
         printlog("--DEVICE DETACHED--", "Gray")

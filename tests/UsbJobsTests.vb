@@ -45,11 +45,16 @@ Public Class UsbJobsTests
     <Fact>
     Public Sub DetachedBoardIsReported()
         Using board As New Board()
+            Dim statusThreads As New List(Of Integer)
+            AddHandler board.Form.ToolStripStatusLabel1.TextChanged, Sub() statusThreads.Add(Threading.Thread.CurrentThread.ManagedThreadId)
             board.Attach()
             Board.WaitFor(Function() board.Log.Contains("Version:"))
             board.Detach()
             Board.WaitFor(Function() board.Log.Contains("--DEVICE DETACHED--"))
             Assert.Equal("USB Detached", board.Form.ToolStripStatusLabel1.Text)
+            ' Both changes of the status are made on the form's own thread.
+            Dim formThread = Threading.Thread.CurrentThread.ManagedThreadId
+            Assert.Equal({formThread, formThread}, statusThreads.ToArray())
         End Using
     End Sub
 

@@ -21,20 +21,30 @@ Namespace Global.System.Management
     Public Class ManagementEventWatcher
         Public Property Query As WqlEventQuery
         Public Event EventArrived(sender As Object, e As EventArrivedEventArgs)
+        Private watching As Boolean
 
         Public Sub Start()
             If Query.QueryString.IndexOf("Win32_DeviceChangeEvent", StringComparison.OrdinalIgnoreCase) < 0 Then Return
+            watching = True
             Dim watcher As New Thread(AddressOf WatchDevices) With {.IsBackground = True}
             watcher.Start()
         End Sub
 
         ''' <summary>
-        ''' Raises EventArrived on this worker thread whenever a device node appears or goes.
+        ''' Ends the watch at its next look.
+        ''' </summary>
+        Public Sub [Stop]()
+            watching = False
+        End Sub
+
+        ''' <summary>
+        ''' Raises EventArrived on this worker thread whenever a device node appears or goes, until Stop.
         ''' </summary>
         Private Sub WatchDevices()
             Dim nodes As New HashSet(Of String)(Directory.GetFileSystemEntries("/dev"))
             Do
                 Thread.Sleep(500)
+                If Not watching Then Return
                 Dim current As New HashSet(Of String)(Directory.GetFileSystemEntries("/dev"))
                 If Not current.SetEquals(nodes) Then
                     nodes = current
