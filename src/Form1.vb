@@ -469,7 +469,7 @@ Public Class Form1
     ''' <summary>
     ''' Moves focus away so the read-only instructions never hold the caret.
     ''' </summary>
-    Private Sub TextBox1_GotFocus(sender As Object, e As EventArgs) Handles TextBox2.GotFocus
+    Private Sub TextBox2_GotFocus(sender As Object, e As EventArgs) Handles TextBox2.GotFocus
         GroupBox1.Focus()
 
     End Sub
