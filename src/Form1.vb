@@ -555,10 +555,10 @@ Public Class Form1
 
                 ' Backspace changes the display only while the caret is on the last line.
                 If e.KeyChar = ControlChars.Back Then
-                    Dim A As Integer = RichTextBox1.GetLineFromCharIndex(RichTextBox1.TextLength - 1)
-                    Dim B As Integer = RichTextBox1.GetLineFromCharIndex(RichTextBox1.SelectionStart)
-                    Debug.WriteLine(CStr(A) + " : " + CStr(B))
-                    If (A = B) Then
+                    Dim lastLine As Integer = RichTextBox1.GetLineFromCharIndex(RichTextBox1.TextLength - 1)
+                    Dim caretLine As Integer = RichTextBox1.GetLineFromCharIndex(RichTextBox1.SelectionStart)
+                    Debug.WriteLine(CStr(lastLine) + " : " + CStr(caretLine))
+                    If (lastLine = caretLine) Then
                         RichTextBox1.Select(RichTextBox1.Text.Length - 1, 1)
                         RichTextBox1.SelectedText = ""
                     End If
